@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="keyrotation2.aspx.vb" Inherits="admin_encryptionkeys_keyrotation2" enableSessionState="True" ViewStateEncryptionMode="Always" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="keyrotation2.aspx.vb" Inherits="admin_encryptionkeys_keyrotation2" enableSessionState="True" ViewStateEncryptionMode="Always" %>
 
 <!DOCTYPE html>
 
