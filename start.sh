@@ -49,6 +49,7 @@ error_log $WORK/nginx/error.log;
 events {}
 http {
   access_log off;
+  charset utf-8;
   client_body_temp_path $WORK/nginx/body;
   fastcgi_temp_path $WORK/nginx/fastcgi;
   proxy_temp_path $WORK/nginx/proxy;
