@@ -179,6 +179,15 @@ End Class
 Public Class GridSettings
     Public Property Mode As String
     Public Property CaseSensitive As Boolean
+    Public Property AllowRowSelect As Boolean
+    Public Property AllowResizeToFit As Boolean
+    Public Property AllowColumnResize As Boolean
+    Public Property AllowRowResize As Boolean
+    Public Property ResizeGridOnColumnResize As Boolean
+    Public Property ClipCellContentOnResize As Boolean
+    Public Property EnableRealTimeResize As Boolean
+    Public Property Duration As Integer
+    Public Property Type As String
 End Class
 
 <ParseChildren(True)>
@@ -190,21 +199,11 @@ Public Class GridClientSettings
     Public Property EnableRowHoverStyle As Boolean
 
     <PersistenceMode(PersistenceMode.InnerProperty)>
-    Public ReadOnly Property Selecting As New GridResizing
+    Public ReadOnly Property Selecting As New GridSettings
 
     <PersistenceMode(PersistenceMode.InnerProperty)>
-    Public ReadOnly Property Resizing As New GridResizing
+    Public ReadOnly Property Resizing As New GridSettings
 
-End Class
-
-Public Class GridResizing
-    Public Property AllowRowSelect As Boolean
-    Public Property AllowResizeToFit As Boolean
-    Public Property AllowColumnResize As Boolean
-    Public Property AllowRowResize As Boolean
-    Public Property ResizeGridOnColumnResize As Boolean
-    Public Property ClipCellContentOnResize As Boolean
-    Public Property EnableRealTimeResize As Boolean
 End Class
 
 <ParseChildren(True)>
@@ -214,11 +213,6 @@ Public Class GridFilterMenu
     Public Property EnableTheming As Boolean
 
     <PersistenceMode(PersistenceMode.InnerProperty)>
-    Public ReadOnly Property CollapseAnimation As New GridAnimation
+    Public ReadOnly Property CollapseAnimation As New GridSettings
 
-End Class
-
-Public Class GridAnimation
-    Public Property Duration As Integer
-    Public Property Type As String
 End Class
