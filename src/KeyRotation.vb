@@ -248,7 +248,7 @@ Public Class KeyRotation
     ''' <summary>
     ''' AES with a fresh random IV in front of the encrypted bytes, as base64 text.
     ''' </summary>
-    Private Shared Function Encrypt(ByVal PlainText As String, ByVal Key() As Byte) As String
+    Friend Shared Function Encrypt(ByVal PlainText As String, ByVal Key() As Byte) As String
         Using aes As Aes = Aes.Create()
             aes.Key = Key
             aes.GenerateIV()
@@ -261,7 +261,7 @@ Public Class KeyRotation
         End Using
     End Function
 
-    Private Shared Function Decrypt(ByVal CipherText As String, ByVal Key() As Byte) As String
+    Friend Shared Function Decrypt(ByVal CipherText As String, ByVal Key() As Byte) As String
         Dim bytes() As Byte = Convert.FromBase64String(CipherText)
         Using aes As Aes = Aes.Create()
             aes.Key = Key

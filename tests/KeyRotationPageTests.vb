@@ -85,7 +85,7 @@ Public Class KeyRotationPageTests
     End Sub
 
     <Fact>
-    Public Sub FirstLoadRefusesUsersWithoutTheRole()
+    Public Sub FirstLoadRefusesUsersWithoutTheRoleAndWhileAppSettingsIsProtected()
 
         Reset()
         Execute("UPDATE ReEncryptionStatus SET Status = 2, RecordCount = 99 WHERE TableName = @v", "Scripts")
@@ -93,6 +93,26 @@ Public Class KeyRotationPageTests
         Dim refused As HttpResponseMessage = New PageSession("outsider").Open()
         Assert.Equal(HttpStatusCode.Found, refused.StatusCode)
         Assert.Equal("/error/nonsecurityadmin.aspx", refused.Headers.Location.OriginalString)
+        Assert.Equal(2L, Status("Scripts"))
+        Assert.Equal(99L, Query("SELECT RecordCount FROM ReEncryptionStatus WHERE TableName = 'Scripts'"))
+
+        ' A role holder is refused too while appSettings is in its protected form, encrypted under the
+        ' key of the provider that web.config registers.
+        Execute("INSERT INTO SecurityAdmins (UserID, Role) VALUES (@v, '" & Role & "')", "holder")
+        Dim plain As String = IO.File.ReadAllText(WebConfigPath)
+        Dim config As XDocument = XDocument.Parse(plain)
+        Dim provider As XElement = config.Root.Element("configProtectedData").Element("providers").Element("add")
+        Dim appSettings As XElement = config.Root.Element("appSettings")
+        appSettings.ReplaceWith(New XElement("appSettings", New XAttribute("configProtectionProvider", provider.Attribute("name").Value),
+            New XElement("EncryptedData", New XElement("CipherData", New XElement("CipherValue", Encrypt(appSettings.ToString(), provider.Attribute("encryptionKey").Value))))))
+        Try
+            config.Save(WebConfigPath)
+            refused = New PageSession("holder").Open()
+        Finally
+            IO.File.WriteAllText(WebConfigPath, plain)
+        End Try
+        Assert.Equal(HttpStatusCode.Found, refused.StatusCode)
+        Assert.Equal("/help/appsettingsencrypted2.aspx", refused.Headers.Location.OriginalString)
         Assert.Equal(2L, Status("Scripts"))
         Assert.Equal(99L, Query("SELECT RecordCount FROM ReEncryptionStatus WHERE TableName = 'Scripts'"))
 
