@@ -105,11 +105,15 @@ Public Class KeyRotationPageTests
         Dim appSettings As XElement = config.Root.Element("appSettings")
         appSettings.ReplaceWith(New XElement("appSettings", New XAttribute("configProtectionProvider", provider.Attribute("name").Value),
             New XElement("EncryptedData", New XElement("CipherData", New XElement("CipherValue", Encrypt(appSettings.ToString(), provider.Attribute("encryptionKey").Value))))))
+        Dim holder As New PageSession("holder")
         Try
             config.Save(WebConfigPath)
-            refused = New PageSession("holder").Open()
+            holder.OpenAfterReload(HttpStatusCode.Found, "/help/appsettingsencrypted2.aspx")
+            Execute("UPDATE ReEncryptionStatus SET Status = 2, RecordCount = 99 WHERE TableName = @v", "Scripts")
+            refused = holder.Open()
         Finally
             IO.File.WriteAllText(WebConfigPath, plain)
+            holder.OpenAfterReload(HttpStatusCode.OK, Nothing)
         End Try
         Assert.Equal(HttpStatusCode.Found, refused.StatusCode)
         Assert.Equal("/help/appsettingsencrypted2.aspx", refused.Headers.Location.OriginalString)
@@ -159,6 +163,22 @@ Public Class KeyRotationPageTests
             Dim response As HttpResponseMessage = client.GetAsync(url).Result
             lastHtml = response.Content.ReadAsStringAsync().Result
             Return response
+        End Function
+
+        ' Mono reloads the site when web.config changes. Until then the page answers with the old settings,
+        ' and a request that comes while the old site unloads gets no answer at all, so the page is opened
+        ' again, and a request with no answer given up, until the reloaded site answers as expected.
+        Public Function OpenAfterReload(ByVal status As HttpStatusCode, ByVal location As String) As HttpResponseMessage
+            For attempt As Integer = 1 To 20
+                Try
+                    Dim response As HttpResponseMessage = client.GetAsync(url, New Threading.CancellationTokenSource(TimeSpan.FromSeconds(30)).Token).Result
+                    If response.StatusCode = status AndAlso response.Headers.Location?.OriginalString = location Then
+                        Return response
+                    End If
+                Catch unanswered As AggregateException When TypeOf unanswered.InnerException Is TaskCanceledException
+                End Try
+            Next
+            Throw New TimeoutException("The site did not answer " & status & " " & location & " after web.config changed.")
         End Function
 
         Public Function Send(ByVal target As String) As HttpResponseMessage
