@@ -111,14 +111,14 @@ Public Class KeyRotationPageTests
             holder.OpenAfterReload(HttpStatusCode.Found, "/help/appsettingsencrypted2.aspx")
             Execute("UPDATE ReEncryptionStatus SET Status = 2, RecordCount = 99 WHERE TableName = @v", "Scripts")
             refused = holder.Open()
+            Assert.Equal(HttpStatusCode.Found, refused.StatusCode)
+            Assert.Equal("/help/appsettingsencrypted2.aspx", refused.Headers.Location.OriginalString)
+            Assert.Equal(2L, Status("Scripts"))
+            Assert.Equal(99L, Query("SELECT RecordCount FROM ReEncryptionStatus WHERE TableName = 'Scripts'"))
         Finally
             IO.File.WriteAllText(WebConfigPath, plain)
             holder.OpenAfterReload(HttpStatusCode.OK, Nothing)
         End Try
-        Assert.Equal(HttpStatusCode.Found, refused.StatusCode)
-        Assert.Equal("/help/appsettingsencrypted2.aspx", refused.Headers.Location.OriginalString)
-        Assert.Equal(2L, Status("Scripts"))
-        Assert.Equal(99L, Query("SELECT RecordCount FROM ReEncryptionStatus WHERE TableName = 'Scripts'"))
 
     End Sub
 
