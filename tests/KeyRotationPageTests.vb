@@ -168,18 +168,18 @@ Public Class KeyRotationPageTests
         ' Mono reloads the site when web.config changes. Until then the page answers with the old settings,
         ' and a request that comes while the old site unloads gets no answer at all, so the page is opened
         ' again, and a request with no answer given up, until the reloaded site answers as expected.
-        Public Function OpenAfterReload(ByVal status As HttpStatusCode, ByVal location As String) As HttpResponseMessage
+        Public Sub OpenAfterReload(ByVal status As HttpStatusCode, ByVal location As String)
             For attempt As Integer = 1 To 20
                 Try
                     Dim response As HttpResponseMessage = client.GetAsync(url, New Threading.CancellationTokenSource(TimeSpan.FromSeconds(30)).Token).Result
                     If response.StatusCode = status AndAlso response.Headers.Location?.OriginalString = location Then
-                        Return response
+                        Return
                     End If
                 Catch unanswered As AggregateException When TypeOf unanswered.InnerException Is TaskCanceledException
                 End Try
             Next
             Throw New TimeoutException("The site did not answer " & status & " " & location & " after web.config changed.")
-        End Function
+        End Sub
 
         Public Function Send(ByVal target As String) As HttpResponseMessage
             Dim fields As New Dictionary(Of String, String)
