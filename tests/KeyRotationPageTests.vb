@@ -85,7 +85,7 @@ Public Class KeyRotationPageTests
     End Sub
 
     <Fact>
-    Public Sub FirstLoadRefusesUsersWithoutTheRoleAndWhileAppSettingsIsProtected()
+    Public Sub PageRefusesUsersWithoutTheRoleAndWhileAppSettingsIsProtected()
 
         Reset()
         Execute("UPDATE ReEncryptionStatus SET Status = 2, RecordCount = 99 WHERE TableName = @v", "Scripts")
@@ -95,6 +95,17 @@ Public Class KeyRotationPageTests
         Assert.Equal("/error/nonsecurityadmin.aspx", refused.Headers.Location.OriginalString)
         Assert.Equal(2L, Status("Scripts"))
         Assert.Equal(99L, Query("SELECT RecordCount FROM ReEncryptionStatus WHERE TableName = 'Scripts'"))
+
+        ' A postback is refused too once the role is gone, before an audit entry, a key or a status changes.
+        Execute("INSERT INTO SecurityAdmins (UserID, Role) VALUES (@v, '" & Role & "')", "revoked")
+        Dim revoked As New PageSession("revoked")
+        revoked.Open()
+        Execute("DELETE FROM SecurityAdmins")
+        refused = revoked.Send("BeginUpgradeButton")
+        Assert.Equal(HttpStatusCode.Found, refused.StatusCode)
+        Assert.Equal("/error/nonsecurityadmin.aspx", refused.Headers.Location.OriginalString)
+        Assert.Equal(0L, Query("SELECT COUNT(*) FROM Auditing"))
+        Assert.Equal(1L, Status("AccessRequestApprovers"))
 
         ' A role holder is refused too while appSettings is in its protected form, encrypted under the
         ' key of the provider that web.config registers.

@@ -70,8 +70,8 @@ Public Class admin_encryptionkeys_keyrotation2
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        ' Setup and checks run only on the first request. Postbacks only raise the request time
-        ' limit again.
+        ' Setup and the settings check run only on the first request. Postbacks check the role again
+        ' and raise the request time limit again.
         If Page.IsPostBack = False Then
 
             litHead.Text = Environment.NewLine & Common.ReturnCSSStyling()
@@ -113,6 +113,12 @@ Public Class admin_encryptionkeys_keyrotation2
             RuntimeSection.ExecutionTimeout = System.TimeSpan.FromMinutes(60)
 
         Else
+
+            ' The role can be gone since the first load, so a postback without it never reaches the
+            ' key generation or a table handler.
+            If Not SecurityAdmin.QueryIfSecurityAdminRole("PS Encryption Keys") Then
+                Response.Redirect("/error/nonsecurityadmin.aspx", True)
+            End If
 
             ' Each table is re-encrypted in a separate postback, so every postback must raise the
             ' limit again. The limit from the first load does not carry over.
