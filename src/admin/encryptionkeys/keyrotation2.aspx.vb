@@ -108,7 +108,7 @@ Public Class admin_encryptionkeys_keyrotation2
 
             ' 3600 seconds, one hour. Server.ScriptTimeout applies only to the current request, so
             ' a large table gets up to an hour in its own postback.
-            Server.ScriptTimeout = "3600"
+            Server.ScriptTimeout = 3600
             Dim RuntimeSection As New HttpRuntimeSection
             RuntimeSection.ExecutionTimeout = System.TimeSpan.FromMinutes(60)
 
@@ -122,7 +122,7 @@ Public Class admin_encryptionkeys_keyrotation2
 
             ' Each table is re-encrypted in a separate postback, so every postback must raise the
             ' limit again. The limit from the first load does not carry over.
-            Server.ScriptTimeout = "3600"
+            Server.ScriptTimeout = 3600
             Dim RuntimeSection As New HttpRuntimeSection
             RuntimeSection.ExecutionTimeout = System.TimeSpan.FromMinutes(60)
 
